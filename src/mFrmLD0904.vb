@@ -417,6 +417,8 @@ Public Class mFrmLD0904
             ' ShowDialog blocks until the dialog closes, and Me.Close then ends the program.
             .ShowDialog()
             '終了時テーブルクリア処理
+            ' Mono ignores Close on a disabled form, so the host form is enabled first.
+            Me.Enabled = True
             Me.Close()
         End With
     End Sub
@@ -552,6 +554,8 @@ Public Class mFrmLD0904
                     End If
                 End With
                 sr.Close()
+                ' Mono ignores Close on a disabled form.
+                Me.Enabled = True
                 Me.Close()
 
             End Try

@@ -1,0 +1,3 @@
+Public Class FrmLD0904_設定
+    Inherits Form
+End Class
