@@ -73,16 +73,14 @@ Public Class Frm買掛売掛明細
 
     ''' <summary>Runs the query; shows this form while it runs only when gblnFrmDisp is True.</summary>
     Public Shadows Function ShowDialog() As DialogResult
-        If gblnFrmDisp Then Return MyBase.ShowDialog()
+        If gblnFrmDisp Then
+            Me.Show()
+            Me.Refresh()
+        End If
         sub問合せ()
+        Me.Hide()
         Return DialogResult.OK
     End Function
-
-    Private Sub Frm買掛売掛明細_Shown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Shown
-        Me.Refresh()
-        sub問合せ()
-        Me.Close()
-    End Sub
 
     Private Sub sub問合せ()
         Try

@@ -1816,7 +1816,7 @@ Public Class mFrmLD0904
                 pRow.Item("LINE") = 9999
                 pRow.Item("KUBNNM") = Fnc区分名称(CType(Row.Item("GKUBN"), Integer))
                 pRow.Item("JANNM") = "消費税等"
-                pRow.Item("URIAGE") = CType(pRow.Item("URIAGE"), Decimal) + CType(Row.Item("UR_MEISAI_TAX"), Decimal)
+                pRow.Item("URIAGE") = CType(pRow.Item("URIAGE"), Decimal) + CType(Row.Item("URL_MEISAI_TAX"), Decimal)
 
                 pRow.Item("KYAKUNM") = gFnc顧客名称取得(lngkyaku)
                 pRow.Item("KYAKUKANA") = gFnc顧客カナ氏名取得(lngkyaku)

@@ -7,6 +7,8 @@ Imports System.Reflection
 Friend Module LD0904Run
     ''' <summary>The chooser's answer; empty cancels.</summary>
     Public gstrAnswerFile As String = ""
+    ''' <summary>The folder and name the chooser last offered.</summary>
+    Public gstrOfferedPath, gstrOfferedName As String
     ''' <summary>The texts of the message boxes the program showed.</summary>
     Public glstMsgBox As New List(Of String)
     ''' <summary>Other forms the program opened, handed to the test and closed.</summary>
@@ -15,6 +17,8 @@ Friend Module LD0904Run
     Friend Class clsCommDBTest
         Inherits clsCommDB
         Protected Overrides Function FncCSV_Write_Dialog() As String
+            gstrOfferedPath = mstrCSV_Write_Path
+            gstrOfferedName = mstrCSV_Write_Name
             Return gstrAnswerFile
         End Function
     End Class
@@ -44,8 +48,16 @@ Friend Module LD0904Run
         subSQL(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "LD0904_data.sql")))
     End Sub
 
-    ''' <summary>Starts the program as Main does and runs subAct in its dialog once shown; then F1 ends it.</summary>
-    Public Sub Run(ByVal subAct As Action(Of mFrmLD0904))
+    Private mstrSettings As String
+
+    ''' <summary>
+    ''' Starts the program as Main does and runs subAct in its dialog once shown; then F1 ends it.
+    ''' The settings file is put back as it was first, unless blnKeepSettings.
+    ''' </summary>
+    Public Sub Run(ByVal subAct As Action(Of mFrmLD0904), Optional ByVal blnKeepSettings As Boolean = False)
+        Dim strIni As String = Path.Combine(gstrINI, "初期設定.xml")
+        If mstrSettings Is Nothing Then mstrSettings = File.ReadAllText(strIni, Sjis)
+        If Not blnKeepSettings Then File.WriteAllText(strIni, mstrSettings, Sjis)
         Dim exErr As Exception = Nothing
         Dim thr As New Threading.Thread(Sub()
                                             Try
@@ -101,8 +113,17 @@ Friend Module LD0904Run
         Next
     End Sub
 
-    ''' <summary>The CSV the program wrote, line by line.</summary>
-    Public Function FncCSV(ByVal strFile As String) As String()
-        Return File.ReadAllLines(strFile, System.Text.Encoding.GetEncoding("Shift_JIS"))
+    Public ReadOnly Sjis As System.Text.Encoding = System.Text.Encoding.GetEncoding("Shift_JIS")
+
+    ''' <summary>Runs F8 with the chooser answering a new file in a new folder; the lines written.</summary>
+    Public Function FncF8(ByVal frm As mFrmLD0904) As String()
+        gstrAnswerFile = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath, Path.GetRandomFileName)).FullName, "ld.csv")
+        frm.gFrmプリント範囲_Out(8)
+        Return File.ReadAllLines(gstrAnswerFile, Sjis)
+    End Function
+
+    ''' <summary>The dialog's radio box with this caption.</summary>
+    Public Function FncBox(ByVal strText As String) As RadioButton
+        Return gFrmプリント範囲.Controls.OfType(Of GroupBox).SelectMany(Function(g) g.Controls.OfType(Of RadioButton)).First(Function(b) b.Text = strText)
     End Function
 End Module
