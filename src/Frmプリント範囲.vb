@@ -244,7 +244,7 @@ Public Class Frmプリント範囲
 
     ''' <summary>Asks for a staff code; empty when cancelled.</summary>
     Protected Overridable Function FncInput担当者() As String
-        Return InputBox("担当者コードを入力してください。（１－９９９９９）", "担当者", Format$(glngIni担当者, "00000")).Trim
+        Return InputBox("担当者コード（１－９９９９９）", "担当者", Format$(glngIni担当者, "00000")).Trim
     End Function
 
     ''' <summary>Passes the keys in use (Fkey) to the key panel and shows them.</summary>
