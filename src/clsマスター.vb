@@ -152,6 +152,6 @@ Public Class cls日付管理
     ''' <summary>The closing day in the month of dtmMonth; 99 or a day past the month's end means month end.</summary>
     Private Function Fnc締め日(ByVal dtmMonth As Date) As Date
         Dim intLast As Integer = Date.DaysInMonth(dtmMonth.Year, dtmMonth.Month)
-        Return New Date(dtmMonth.Year, dtmMonth.Month, If(mint締日 >= 99 Or mint締日 > intLast Or mint締日 <= 0, intLast, mint締日))
+        Return New Date(dtmMonth.Year, dtmMonth.Month, If(mint締日 > intLast, intLast, mint締日))
     End Function
 End Class
