@@ -43,6 +43,20 @@ Public Class LD0904StartTests
     End Sub
 
     <Fact>
+    Public Sub ProcessingStoreOtherThan99999_OneStoreBox_QueriesThatStoreOnly()
+        Dim strIni As String = Path.Combine(gstrINI, "初期設定.xml")
+        Run(Sub(frm) Return)
+        File.WriteAllText(strIni, File.ReadAllText(strIni, Sjis).Replace("<Xml処理店舗>99999<", "<Xml処理店舗>2<"), Sjis)
+        Run(Sub(frm)
+                Assert.False(gFrmプリント範囲.txt店舗To.Visible)
+                gFrmプリント範囲.txt日付From.Text = "2026/12/01"
+                gFrmプリント範囲.txt日付To.Text = "2026/12/31"
+                Assert.Equal({"2026/12/04", "2026/12/08"}, FncF8(frm).Where(Function(s) s.Contains("伝票計")).Select(Function(s) Format(CInt(s.Split(","c)(5)), "0000/00/00")))
+            End Sub, blnKeepSettings:=True)
+        Run(Sub(frm) Return)
+    End Sub
+
+    <Fact>
     Public Sub F3_PutsFromDateBackAfterLatestClosingBeforeTo()
         Run(Sub(frm)
                 With gFrmプリント範囲
