@@ -11,7 +11,7 @@ Friend Module LD0904Run
     Public gstrOfferedPath, gstrOfferedName As String
     ''' <summary>The texts of the message boxes the program showed.</summary>
     Public glstMsgBox As New List(Of String)
-    ''' <summary>Other forms the program opened, handed to the test and closed.</summary>
+    ''' <summary>Other forms the program opens are handed to this (when set) and closed.</summary>
     Public gsubOtherForm As Action(Of Form)
 
     Friend Class clsCommDBTest
@@ -106,8 +106,8 @@ Friend Module LD0904Run
             If frm.GetType.Name = "MessageBoxForm" Then
                 glstMsgBox.Add(CStr(frm.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm)))
                 frm.Controls.OfType(Of Button).First.PerformClick()
-            ElseIf TypeOf frm IsNot Frm買掛売掛明細 AndAlso gsubOtherForm IsNot Nothing Then
-                gsubOtherForm(frm)
+            ElseIf TypeOf frm IsNot Frm買掛売掛明細 Then
+                If gsubOtherForm IsNot Nothing Then gsubOtherForm(frm)
                 frm.Close()
             End If
         Next
