@@ -75,12 +75,17 @@ Public Class mFrmRptPrint
     Private Sub subPages_Make()
         Dim strHead As String = ""
         Dim decZan As Decimal = 0
+        Dim intBakTenpo As Integer = -1
+        Dim strTenpoNm As String = ""
         mlstPage.Clear()
         mlstCurrent = Nothing
         For Each pROW As DataRow In gdtbMain.Rows
             Dim intTenpo As Integer = CInt(pROW.Item("TENPO"))
-            Dim strGroup As String = "店舗: " & intTenpo & " " & If(intTenpo = 99999, "店舗合計", gFnc店舗名称取得(intTenpo)) &
-                "　　得意先: " & pROW.Item("KYAKUCD").ToString & " " & gFnc顧客名称取得(CLng(pROW.Item("KYAKUCD")))
+            If intTenpo <> intBakTenpo Then
+                strTenpoNm = If(intTenpo = 99999, "店舗合計", gFnc店舗名称取得(intTenpo))
+                intBakTenpo = intTenpo
+            End If
+            Dim strGroup As String = "店舗: " & intTenpo & " " & strTenpoNm & "　　得意先: " & pROW.Item("KYAKUCD").ToString & " " & pROW.Item("KYAKUNM").ToString
             If mlstCurrent Is Nothing OrElse msngY + LINE_H * If(strGroup <> strHead, 2, 1) > BOTTOM Then subPage_New()
             If strGroup <> strHead OrElse msngY = TOP_ROW Then
                 subText(strGroup, 28, msngY, 0, 9, False)
