@@ -2314,6 +2314,7 @@ Public Class mFrmLD0904
 
             '前残の取得**************************************************************
             Call sub前残高取得()
+            If mdecRec_Cnt = 0 Then Exit Sub
 
             '    ' ''プログレスバー表示
             .CntFP.mcntFPintPbar(1) = 1
@@ -2326,6 +2327,7 @@ Public Class mFrmLD0904
             '伝票合計の取得**************************************************************
 
             Call sub伝票合計取得()
+            If mdecRec_Cnt = 0 Then Exit Sub
 
             '    ' ''プログレスバー表示
             .CntFP.mcntFPintPbar(1) = 2
@@ -2342,6 +2344,7 @@ Public Class mFrmLD0904
 
                 '伝票明細の取得**************************************************************
                 Call sub伝票明細取得()
+                If mdecRec_Cnt = 0 Then Exit Sub
             End If
 
             ' ''プログレスバー表示
@@ -2356,13 +2359,14 @@ Public Class mFrmLD0904
             ' Store always sorts first, so the 99999 total rows come after every single store.
             ' Within a customer, the opening row sorts first because its SDATE is 0. Within a
             ' slip, the TYPE 1 lines come before the TYPE 2 total, and the TYPE 1 lines are
-            ' ordered by LINE.
+            ' ordered by LINE. Name and kana are followed by the code, so customers that share
+            ' them are not mixed.
             If gintSortType = 0 Then
                 strSort = "TENPO , KYAKUCD , SDATE , SEQ , DENP , TYPE ,  LINE "
             ElseIf gintSortType = 1 Then
-                strSort = "TENPO , KYAKUNM , SDATE , SEQ , DENP , TYPE ,  LINE "
+                strSort = "TENPO , KYAKUNM , KYAKUCD , SDATE , SEQ , DENP , TYPE ,  LINE "
             ElseIf gintSortType = 2 Then
-                strSort = "TENPO , KYAKUKANA , SDATE , SEQ , DENP , TYPE ,  LINE "
+                strSort = "TENPO , KYAKUKANA , KYAKUCD , SDATE , SEQ , DENP , TYPE ,  LINE "
 
             End If
 
@@ -2423,8 +2427,8 @@ Public Class mFrmLD0904
             .CntFP.mcntFPstrMsg = ""
             .CntFP.cntsubFP_Disp(5) 'メッセージ消去
 
-            ' The final count replaces the 1 or 0 set by the query steps, and it decides whether
-            ' any output follows.
+            ' The final count replaces the 1 set by the query steps (a step that failed has
+            ' already ended the run with 0), and it decides whether any output follows.
             mdecRec_Cnt = gdtbMain.Rows.Count
 
             If mdecRec_Cnt = 0 Then

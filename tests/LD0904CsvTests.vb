@@ -85,6 +85,36 @@ Public Class LD0904CsvTests
     End Sub
 
     <Fact>
+    Public Sub F8_OrderByKana_CustomersWithTheSameKanaAreNotMixed()
+        subSQL("UPDATE KMF SET KYAKU_KANA = '' WHERE KYAKU IN (1001, 1002)")
+        Dim strByCode() As String = Nothing, strByKana() As String = Nothing
+        Run(Sub(frm)
+                subRange("2026/12/01", "2026/12/31")
+                strByCode = FncF8(frm)
+                FncBox("カナ名").PerformClick()
+                strByKana = FncF8(frm)
+            End Sub)
+        Assert.Equal(strByCode, strByKana)
+    End Sub
+
+    <Fact>
+    Public Sub F8_FailedQuery_ShowsTheErrorAndWritesNoPartialFile()
+        Dim strFile As String = Path.Combine(Path.GetTempPath, Path.GetRandomFileName & ".csv")
+        subSQL("ALTER TABLE URTZM RENAME TO URTZM_OFF")
+        Try
+            Run(Sub(frm)
+                    gFrmプリント範囲.chk2_1.Checked = True
+                    gstrAnswerFile = strFile
+                    frm.gFrmプリント範囲_Out(8)
+                End Sub)
+        Finally
+            subSQL("ALTER TABLE URTZM_OFF RENAME TO URTZM")
+        End Try
+        Assert.Equal({"エラーが発生しましたので、処理を中止してください。"}, glstMsgBox)
+        Assert.False(File.Exists(strFile))
+    End Sub
+
+    <Fact>
     Public Sub F8_OpeningBalance_ClosingPlusSlipsBeforeStart_DetailKindZeroLeftOut()
         Dim strLines() As String = Nothing
         Run(Sub(frm)
