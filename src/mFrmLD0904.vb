@@ -281,7 +281,7 @@ Public Class mFrmLD0904
             .gudtラジオボックス項目Data = gudtラジオボックス項目Data
 
             ReDim .gudt項目Data(UBound(gudt項目Data) + 1)
-            .gudt項目Data = gudt項目Data
+            .gudt項目Data = gudt項目Data.Clone()
 
             '*************************************************************************************************
             '　プロジェクトのプロパティからタイトルバーの表示に「ファイル名.text」を指定
@@ -1144,7 +1144,7 @@ Public Class mFrmLD0904
                             ' gintPrintType tells the report form the mode: 1 display, 2 print at
                             ' once, 3 PDF.
                             FrmRptPrint.ShowDialog()
-                            FrmRptPrint = Nothing
+                            FrmRptPrint.Dispose()
                         Else
                             With gobjCommDB
                                 If .FncGET_MSG(15, 15) = True Then     '15 10 対象データがありません。
@@ -1164,7 +1164,7 @@ Public Class mFrmLD0904
                             'FrmLD0904→FrmRptPrint
                             gintPrintType = 2
                             FrmRptPrint.ShowDialog()
-                            FrmRptPrint = Nothing
+                            FrmRptPrint.Dispose()
                         End If
                     End If
 
@@ -1187,7 +1187,7 @@ Public Class mFrmLD0904
                                 'FrmLD0904→FrmRptPrint
                                 gintPrintType = 3
                                 FrmRptPrint.ShowDialog()
-                                FrmRptPrint = Nothing
+                                FrmRptPrint.Dispose()
                             End If
                         Else
                             With gobjCommDB
