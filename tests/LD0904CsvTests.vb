@@ -1,4 +1,4 @@
-''' <summary>F8 and the ledger queries (issue: CSV and queries).</summary>
+''' <summary>F8 and the ledger queries.</summary>
 Public Class LD0904CsvTests
     Private Const HEAD As String = "店舗,店舗名称,得意先,得意先名称,,伝票日付,伝票番号,取引区分,,明細名（商・部）,売掛売上,売掛返品,売掛入金,残高,備考"
 

@@ -1,6 +1,6 @@
 Imports System.Reflection
 
-''' <summary>The dialog's entry checks, Enter and leave, ⇧F1 and the store name (issue: dialog).</summary>
+''' <summary>The dialog's entry checks, Enter and leave, ⇧F1 and the store name.</summary>
 Public Class LD0904DialogTests
     Public Sub New()
         subData_Load()

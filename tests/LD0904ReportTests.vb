@@ -1,4 +1,4 @@
-''' <summary>F5 表示, F6 即印字, F7 ＰＤＦ and the report's layout (issue: report form).</summary>
+''' <summary>F5 表示, F6 即印字, F7 ＰＤＦ and the report's layout.</summary>
 Public Class LD0904ReportTests
     Public Sub New()
         subData_Load()

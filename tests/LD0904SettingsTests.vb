@@ -1,4 +1,4 @@
-''' <summary>⇧F5 設定 (issue: settings dialog).</summary>
+''' <summary>⇧F5 設定.</summary>
 Public Class LD0904SettingsTests
     Public Sub New()
         subData_Load()

@@ -1,4 +1,4 @@
-''' <summary>The start, the screen definitions, F3 and F1 (issue: build and start).</summary>
+''' <summary>The start, the screen definitions, F3 and F1.</summary>
 Public Class LD0904StartTests
     Public Sub New()
         subData_Load()
