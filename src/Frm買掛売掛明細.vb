@@ -43,7 +43,7 @@ Public Class Frm買掛売掛明細
 
     '基本項目: 番号, 列, 返す名前
     Private Shared ReadOnly mstr基本() As String = {
-        "1,T.DENP_DATE,GDATE", "2,T.TENPO,GTENPO", "4,T.KYAKU,GKAYKU", "5,T.DENP,GDENP",
+        "1,T.DENP_DATE,GDATE", "2,T.TENPO,GTENPO", "4,T.KYAKU,GKYAKU", "5,T.DENP,GDENP",
         "6,T.KUBN,GKUBN", "8,T.DKUBN,GDKUBN", "9,T.REGNO,GREGNO", "10,M.GYO,GGYO"}
 
     '取得項目: 取得番号, 明細番号, 列

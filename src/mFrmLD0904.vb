@@ -180,7 +180,7 @@ Public Class mFrmLD0904
         gintIni端末 = CType(gobjCommDB.Xml初期設定.Xml端末, Integer)
         gstrIni端末名称 = gobjCommDB.Xml初期設定.Xml端末名称
         glngIni担当者 = CType(gobjCommDB.Xml初期設定.Xml担当者, Long)
-        gintInt複数起動 = CType(gobjCommDB.Xml初期設定.Xml複数起動, Integer)
+        gintIni複数起動 = CType(gobjCommDB.Xml初期設定.Xml複数起動, Integer)
         gstrIniオラクル = gobjCommDB.Xml初期設定.Xmlオラクル
         gstrIniCSV_READ_PATH = gobjCommDB.Xml初期設定.XmlCSV_READ_PATH
         gstrIniCSV_READ_PATHLast = gobjCommDB.Xml初期設定.XmlCSV_READ_PATHLast
@@ -436,20 +436,20 @@ Public Class mFrmLD0904
             If .gudtラジオボックス項目Data(2).mintFlag = 1 Then
                 ' For a String, = Nothing is also True for "", which is what an empty command line
                 ' leaves here.
-                If gudtCommandData(1).mstrConnand = Nothing Then
+                If gudtCommandData(1).mstrCommand = Nothing Then
                     .gudtラジオボックス項目Data(2).mblnchkNm6_Chk = True
 
 
                 Else
-                    If IsNumeric(gudtCommandData(1).mstrConnand) = False Then
+                    If IsNumeric(gudtCommandData(1).mstrCommand) = False Then
                         .gudtラジオボックス項目Data(2).mblnchkNm6_Chk = True
 
 
-                    ElseIf CType(gudtCommandData(1).mstrConnand, Integer) = 0 Then
+                    ElseIf CType(gudtCommandData(1).mstrCommand, Integer) = 0 Then
                         .gudtラジオボックス項目Data(2).mblnchkNm6_Chk = True
 
                     Else
-                        Select Case CType(gudtCommandData(1).mstrConnand, Integer)
+                        Select Case CType(gudtCommandData(1).mstrCommand, Integer)
                             Case 1
                                 .gudtラジオボックス項目Data(2).mblnchkNm1_Chk = True
 
@@ -738,11 +738,11 @@ Public Class mFrmLD0904
         Dim intI As Integer
         For intI = 0 To strData.GetUpperBound(0)
             Select Case intI
-                Case 0 : gudtCommandData(1).mstrConnand = strData(0)
-                Case 1 : gudtCommandData(2).mstrConnand = strData(1)
-                Case 2 : gudtCommandData(3).mstrConnand = strData(2)
-                Case 3 : gudtCommandData(4).mstrConnand = strData(3)
-                Case 4 : gudtCommandData(5).mstrConnand = strData(4)
+                Case 0 : gudtCommandData(1).mstrCommand = strData(0)
+                Case 1 : gudtCommandData(2).mstrCommand = strData(1)
+                Case 2 : gudtCommandData(3).mstrCommand = strData(2)
+                Case 3 : gudtCommandData(4).mstrCommand = strData(3)
+                Case 4 : gudtCommandData(5).mstrCommand = strData(4)
                 Case Else
             End Select
         Next
@@ -1621,7 +1621,7 @@ Public Class mFrmLD0904
         Dim paramValue(7) As Object
 
         intTenpo = CType(dROW.Item("GTENPO"), Integer)
-        lngkyaku = CType(dROW.Item("GKAYKU"), Long)
+        lngkyaku = CType(dROW.Item("GKYAKU"), Long)
 
         '-----------
 
@@ -1728,7 +1728,7 @@ Public Class mFrmLD0904
         Dim paramValue(7) As Object
 
         intTenpo = CType(dROW.Item("GTENPO"), Integer)
-        lngkyaku = CType(dROW.Item("GKAYKU"), Long)
+        lngkyaku = CType(dROW.Item("GKYAKU"), Long)
 
         '-----------
 
@@ -1891,7 +1891,7 @@ Public Class mFrmLD0904
         Dim paramValue(7) As Object
 
         intTenpo = CType(dROW.Item("GTENPO"), Integer)
-        lngkyaku = CType(dROW.Item("GKAYKU"), Long)
+        lngkyaku = CType(dROW.Item("GKYAKU"), Long)
 
         '-----------
 
@@ -2127,7 +2127,7 @@ Public Class mFrmLD0904
     ''' Sets the hint and the store and customer conditions shared by all three queries. Each query
     ''' calls this after subPara_new.
     ''' </summary>
-    Private Sub sub売掛売掛明細_共通項目作成()
+    Private Sub sub買掛売掛明細_共通項目作成()
 
         With gFrm買掛売掛明細
             '個別Syori項目
@@ -2244,11 +2244,10 @@ Public Class mFrmLD0904
         Dim strSort As String
         Dim intTenpo As Integer
         Dim intBakTenpo As Integer
-        Dim intBakType As Integer
+        Dim intType As Integer
 
         Dim strWork As String
-        Dim lngcode As Long
-        Dim lngCast As Long
+        Dim lngKyaku As Long
 
         ' Customer-code order is the default when no sort option is checked.
         strSort = "TENPO , KYAKUCD , SDATE , SEQ , DENP , TYPE ,  LINE "
@@ -2388,7 +2387,7 @@ Public Class mFrmLD0904
 
             If gblnZanariOnly = True Then
 
-                lngCode = 9999999999999
+                lngBakCode = 9999999999999
                 intBakTenpo = 99999
 
                 ' The loop runs from the last row to the first so that Remove only shifts rows
@@ -2396,24 +2395,24 @@ Public Class mFrmLD0904
                 For intCo = gdtbMain.Rows.Count - 1 To 0 Step -1
 
                     ROW = gdtbMain.Rows(intCo)
-                    lngCast = CType(ROW.Item("KYAKUCD"), Long)
+                    lngKyaku = CType(ROW.Item("KYAKUCD"), Long)
                     intTenpo = CType(ROW.Item("TENPO"), Integer)
-                    intBakType = CType(ROW.Item("TYPE"), Integer)
+                    intType = CType(ROW.Item("TYPE"), Integer)
 
                     ' Walking backwards, a change of store or customer against the row just
                     ' visited marks the last row of a group. If an opening row is also the last
                     ' row of its group, that customer has no slip in the range. Such a row is
                     ' removed only when its balance is 0. The starting values stand for "no
                     ' following row".
-                    If intTenpo <> intBakTenpo Or lngCast <> lngCode Then
+                    If intTenpo <> intBakTenpo Or lngKyaku <> lngBakCode Then
 
-                        If intBakType = 0 And CType(ROW.Item("ZAN"), Decimal) = 0 Then
+                        If intType = 0 And CType(ROW.Item("ZAN"), Decimal) = 0 Then
                             gdtbMain.Rows.Remove(ROW)
 
                         End If
                     End If
 
-                    lngCode = lngCast
+                    lngBakCode = lngKyaku
                     intBakTenpo = intTenpo
 
 
@@ -2545,7 +2544,7 @@ Public Class mFrmLD0904
             .gParaヒント(7).strHinto = " /* +INDEX(sitzt_idx_1) */ "
 
             'Mainの呼び出し
-            sub売掛売掛明細_共通項目作成()
+            sub買掛売掛明細_共通項目作成()
 
             .gPara基本(2).intGroup = 0
 
@@ -2586,16 +2585,16 @@ Public Class mFrmLD0904
     End Sub
     Private Sub sub前残取得処理_1()
         Dim intCo As Integer
-        Dim intMe As Integer
+        Dim intRec_Cnt As Integer
 
         Dim ROW1 As DataRow
 
-        intMe = gFrm買掛売掛明細.gudtOutTable_1.Rows.Count
+        intRec_Cnt = gFrm買掛売掛明細.gudtOutTable_1.Rows.Count
 
         With gFrm買掛売掛明細
-            If intMe = 0 Then
+            If intRec_Cnt = 0 Then
             Else
-                For intCo = 0 To intMe - 1
+                For intCo = 0 To intRec_Cnt - 1
                     ROW1 = .gudtOutTable_1.Rows(intCo)
                     '伝票データへセット
                     Call Sub前残データ_Set(ROW1)
@@ -2621,7 +2620,7 @@ Public Class mFrmLD0904
             .gParaヒント(5).strHinto = " /* +INDEX(urtzt_idx_1) */ "
 
             'Mainの呼び出し
-            sub売掛売掛明細_共通項目作成()
+            sub買掛売掛明細_共通項目作成()
 
             .gPara基本(2).intGroup = 0
 
@@ -2666,17 +2665,17 @@ Public Class mFrmLD0904
 
     Private Sub sub伝票合計取得処理_1()
         Dim intCo As Integer
-        Dim intMe As Integer
+        Dim intRec_Cnt As Integer
 
         Dim ROW1 As DataRow
 
-        intMe = gFrm買掛売掛明細.gudtOutTable_1.Rows.Count
+        intRec_Cnt = gFrm買掛売掛明細.gudtOutTable_1.Rows.Count
 
         With gFrm買掛売掛明細
-            If intMe = 0 Then
+            If intRec_Cnt = 0 Then
             Else
 
-                For intCo = 0 To intMe - 1
+                For intCo = 0 To intRec_Cnt - 1
 
                     ' Rows whose GDKUBN is 0 are skipped and never reach the table.
                     ROW1 = .gudtOutTable_1.Rows(intCo)
@@ -2708,7 +2707,7 @@ Public Class mFrmLD0904
             .gParaヒント(6).strHinto = " /* +INDEX(sitzM_idx_1) */ "
 
             'Mainの呼び出し
-            sub売掛売掛明細_共通項目作成()
+            sub買掛売掛明細_共通項目作成()
 
             .gPara基本(2).intGroup = 0
             .gPara基本(4).intGroup = 1
@@ -2755,17 +2754,17 @@ Public Class mFrmLD0904
     End Sub
     Private Sub sub伝票明細取得処理_1()
         Dim intCo As Integer
-        Dim intMe As Integer
+        Dim intRec_Cnt As Integer
 
         Dim ROW As DataRow
 
-        intMe = gFrm買掛売掛明細.gudtOutTable_1.Rows.Count
+        intRec_Cnt = gFrm買掛売掛明細.gudtOutTable_1.Rows.Count
 
         With gFrm買掛売掛明細
-            If intMe = 0 Then
+            If intRec_Cnt = 0 Then
             Else
 
-                For intCo = 0 To intMe - 1
+                For intCo = 0 To intRec_Cnt - 1
                     ROW = .gudtOutTable_1.Rows(intCo)
                     '伝票データへセット
                     Call Sub伝票明細データ_Set(ROW)

@@ -22,7 +22,7 @@ Public Class mFrmRptPrint
     Public mlstPage As New List(Of List(Of udtItem))
 
     Private Const FONT_NAME As String = "IPAGothic"
-    Private Const PAGE_W As Single = 595, PAGE_H As Single = 842, LINE_H As Single = 13, TOP_ROW As Single = 104, BOTTOM As Single = 800
+    Private Const PAGE_W As Single = 595, PAGE_H As Single = 842, LINE_H As Single = 13, TOP_ROW As Single = 104, BOTTOM_ROW As Single = 800
     '列: 伝票日付, 伝票番号, 取引区分, 明細部, 売上, 返品, 入金, 残高, 備考 (左端, 幅, 右寄せ)
     Private Shared ReadOnly msngCol(,) As Single = {{28, 44, 0}, {80, 36, 1}, {122, 48, 0}, {172, 96, 0}, {270, 48, 1}, {320, 48, 1}, {370, 48, 1}, {420, 58, 1}, {486, 80, 0}}
 
@@ -86,7 +86,7 @@ Public Class mFrmRptPrint
                 intBakTenpo = intTenpo
             End If
             Dim strGroup As String = "店舗: " & intTenpo & " " & strTenpoNm & "　　得意先: " & pROW.Item("KYAKUCD").ToString & " " & pROW.Item("KYAKUNM").ToString
-            If mlstCurrent Is Nothing OrElse msngY + LINE_H * If(strGroup <> strHead, 2, 1) > BOTTOM Then subPage_New()
+            If mlstCurrent Is Nothing OrElse msngY + LINE_H * If(strGroup <> strHead, 2, 1) > BOTTOM_ROW Then subPage_New()
             If strGroup <> strHead OrElse msngY = TOP_ROW Then
                 subText(strGroup, 28, msngY, 0, 9, False)
                 msngY += LINE_H
