@@ -128,7 +128,7 @@ Public Class mFrmLD0904
         End If
 
         'ライン監視からの起動時
-        If mcnnMate.State = 0 Then 'Closed
+        If mcnnMate.State = ConnectionState.Closed Then
 
             'DBのオープン
             If gobjCommDB.pfcDBOpen = False Then
@@ -2252,20 +2252,19 @@ Public Class mFrmLD0904
         ' Customer-code order is the default when no sort option is checked.
         strSort = "TENPO , KYAKUCD , SDATE , SEQ , DENP , TYPE ,  LINE "
         mintStepCo = 1
-        Dim Sort_Type As SortType = Nothing
 
-        ' rbn1_1 sorts by code (0), rbn1_2 by name (1), rbn1_3 by kana (2).
+        ' rbn1_1 sorts by code, rbn1_2 by name, rbn1_3 by kana.
         If gFrmプリント範囲.rbn1_1.Checked = True Then
             'キー
             gintRbn1_Type = 1
-            gintSortType = 0
+            gintSortType = SortType.コード
         ElseIf gFrmプリント範囲.rbn1_2.Checked = True Then
             '名称
-            gintSortType = 1
+            gintSortType = SortType.名称
             gintRbn1_Type = 2
         ElseIf gFrmプリント範囲.rbn1_3.Checked = True Then
             'カナ
-            gintSortType = 2
+            gintSortType = SortType.カナ
             gintRbn1_Type = 3
         End If
 
@@ -2360,11 +2359,11 @@ Public Class mFrmLD0904
             ' slip, the TYPE 1 lines come before the TYPE 2 total, and the TYPE 1 lines are
             ' ordered by LINE. Name and kana are followed by the code, so customers that share
             ' them are not mixed.
-            If gintSortType = 0 Then
+            If gintSortType = SortType.コード Then
                 strSort = "TENPO , KYAKUCD , SDATE , SEQ , DENP , TYPE ,  LINE "
-            ElseIf gintSortType = 1 Then
+            ElseIf gintSortType = SortType.名称 Then
                 strSort = "TENPO , KYAKUNM , KYAKUCD , SDATE , SEQ , DENP , TYPE ,  LINE "
-            ElseIf gintSortType = 2 Then
+            ElseIf gintSortType = SortType.カナ Then
                 strSort = "TENPO , KYAKUKANA , KYAKUCD , SDATE , SEQ , DENP , TYPE ,  LINE "
 
             End If
