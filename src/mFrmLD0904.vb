@@ -103,17 +103,6 @@ Public Class mFrmLD0904
     ''' definitions and the table schema before the dialog is shown.
     ''' </summary>
     Private Sub mFrmLD0904_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim strWork As String
-        Dim lngCode As Long
-        Dim lngCause As Long
-        Dim intTenpoCode As Integer
-        Dim lngCd As Long
-        Dim intMain As Integer
-        Dim lngSub As Long
-
-        Const DBA_SCH As String = "dba_tab_columns"
-        Const MATEWORK_SCH As String = "MATEWORK.dba_tab_columns"
-
         gstrVER = "Ver " & Me.ProductVersion
         gstrAPL_PATH = Application.StartupPath
         gobjCommDB.mstrPATH = gstrAPL_PATH
@@ -1000,14 +989,9 @@ Public Class mFrmLD0904
     Private Function Fnc前回締日取得(ByVal intDate As Integer) As Integer
 
         Dim intRtn As Integer = 0
-        With gFrmプリント範囲
-
-
-            With gFrm買掛売掛明細
-                .gintIni会社 = gintIni会社
-                intRtn = .FncURL売掛締日_DownGet(intDate)
-            End With
-
+        With gFrm買掛売掛明細
+            .gintIni会社 = gintIni会社
+            intRtn = .FncURL売掛締日_DownGet(intDate)
         End With
         Return intRtn
 
@@ -1190,9 +1174,7 @@ Public Class mFrmLD0904
                                 FrmRptPrint.Dispose()
                             End If
                         Else
-                            With gobjCommDB
-                                gFrmプリント範囲.CntFP.mcntFPstrMsg = ""
-                            End With
+                            .CntFP.mcntFPstrMsg = ""
                             .CntFP.cntsubFP_Disp(5) 'メッセージ消去
                         End If
                     End If
@@ -1221,16 +1203,7 @@ Public Class mFrmLD0904
     ''' entry error, or when no store grouping is checked.
     ''' </summary>
     Private Function Fnc実行条件チェック() As Boolean
-        Dim lngKyaku_S As Long
-        Dim lngKyaku_E As Long
-        Dim lblName As String
-        Dim blnZero_On As Boolean = True
-
         Fnc実行条件チェック = True
-
-        lngKyaku_S = CType(gFrmプリント範囲.txt得意先From.Text, Long)
-        lngKyaku_E = CType(gFrmプリント範囲.txt得意先To.Text, Long)
-        lblName = Replace(gFrmプリント範囲.lbl得意先.Text, "*", "")
 
         With gFrmプリント範囲
             If .mblnERR_On = True Then
@@ -1283,7 +1256,6 @@ Public Class mFrmLD0904
     ''' Asks for the file through the common chooser, then writes the header and data rows.
     ''' </summary>
     Private Sub subＣＳＶ書出処理()
-        Dim strFileName As String
         Dim intWork As Integer
 
         With gobjCommDB
@@ -1309,7 +1281,6 @@ Public Class mFrmLD0904
 
         gobjCommDB.pfcCSV_Write_Main()
 
-        strFileName = gobjCommDB.mstrCSV_Write_File_Name
         intWork = gobjCommDB.mintCSV_Write_Status
 
         ' Status 0 means a usable file was chosen, 1 means a wrong extension, and 2 means a name
@@ -1412,16 +1383,11 @@ Public Class mFrmLD0904
     ''' Returns True unless a line fails to write.
     ''' </summary>
     Private Function fncCSV_Write_Item() As Boolean
-        Dim ColMax As Integer = gdtbMain.Columns.Count
         Dim intRecCo As Integer = 0
-        Dim decRecCount As Decimal = 0
         Dim decZan As Decimal = 0
-        Dim lngBakCode As Long
-
 
         Dim strWork As String
 
-        Dim intTenpoFlag As Integer
         With gFrmプリント範囲.CntFP
             .mcntFPintPbar(0) = gdtbMain.Rows.Count
             .mcntFPintPbar(1) = intRecCo
@@ -1947,7 +1913,6 @@ Public Class mFrmLD0904
     Private Sub subMain_Insert_伝票明細(ByVal Row As DataRow, ByVal intTenpo As Integer, ByVal lngkyaku As Long)
         Dim pRow As DataRow
 
-        Dim KOSU, URIAGE, HENPIN, ZAN As Decimal
         Dim intTenpo_Com As Integer
         Dim lngJan_Com As Long, lngBumon_Com As Integer
 
@@ -2178,7 +2143,6 @@ Public Class mFrmLD0904
     ''' 0, before the report form has run.
     ''' </summary>
     Private Function subPDFFile_Out() As Integer
-        Dim strFileName As String
         Dim intWork As Integer
         '項目編集
 
@@ -2191,7 +2155,6 @@ Public Class mFrmLD0904
 
         gobjCommDB.pfcCSV_Write_Main()
 
-        strFileName = gobjCommDB.mstrCSV_Write_File_Name
         intWork = gobjCommDB.mintCSV_Write_Status
 
         Select Case intWork
@@ -2238,15 +2201,11 @@ Public Class mFrmLD0904
     Private Sub sub問合せ実行処理()
         Dim ROW As DataRow
         Dim intCo As Integer
-        Dim decRecCount As Decimal = 0
-        Dim decZan As Decimal = 0
         Dim lngBakCode As Long
         Dim strSort As String
         Dim intTenpo As Integer
         Dim intBakTenpo As Integer
         Dim intType As Integer
-
-        Dim strWork As String
         Dim lngKyaku As Long
 
         ' Customer-code order is the default when no sort option is checked.
@@ -2281,7 +2240,6 @@ Public Class mFrmLD0904
 
         '1:キー/2:名称/3:カナ
 
-        Dim pCtrl As Control
         Dim dtbTable As DataTable
         Dim dtvTable As DataView
         Dim drvRow As DataRowView
@@ -2319,8 +2277,7 @@ Public Class mFrmLD0904
             .CntFP.cntsubFP_Disp(6)
 
             ''''画面の更新（再描画)
-            pCtrl = CType(.CntFP, Control)
-            pCtrl.Refresh()
+            .CntFP.Refresh()
 
             '伝票合計の取得**************************************************************
 
@@ -2332,8 +2289,7 @@ Public Class mFrmLD0904
             .CntFP.cntsubFP_Disp(6)
 
             ''''画面の更新（再描画)
-            pCtrl = CType(.CntFP, Control)
-            pCtrl.Refresh()
+            .CntFP.Refresh()
 
 
             ' Detail lines are fetched only when detail printing is checked; this is the only
@@ -2351,8 +2307,7 @@ Public Class mFrmLD0904
 
             ''''画面の更新（再描画)
 
-            pCtrl = CType(.CntFP, Control)
-            pCtrl.Refresh()
+            .CntFP.Refresh()
 
             ' Store always sorts first, so the 99999 total rows come after every single store.
             ' Within a customer, the opening row sorts first because its SDATE is 0. Within a
@@ -2778,8 +2733,6 @@ Public Class mFrmLD0904
     ''' error.
     ''' </summary>
     Private Sub subErr_Syori()
-        Dim ctl As Control
-
         MsgBox("エラーが発生しましたので、処理を中止してください。")
 
         mdecRec_Cnt = 0
